@@ -1,0 +1,20 @@
+Public Class RTLProgressBar
+    Inherits ProgressBar
+
+    ''' <summary>
+    ''' With RightToLeft Yes the bar is created mirrored, so it fills from the right edge.
+    ''' </summary>
+    Protected Overrides ReadOnly Property CreateParams() As System.Windows.Forms.CreateParams
+        Get
+            Dim cp As CreateParams = MyBase.CreateParams
+            If Me.RightToLeft = RightToLeft.Yes Then
+                CP.ExStyle = CP.ExStyle Or WS_EX_LAYOUTRTL Or WS_EX_NOINHERITLAYOUT
+            End If
+            Return cp
+        End Get
+    End Property
+
+    Private Const WS_EX_LAYOUTRTL As Integer = 4194304
+    Private Const WS_EX_NOINHERITLAYOUT As Integer = 1048576
+
+End Class
