@@ -99,7 +99,7 @@ Public Class Animation
         Argument.ToValue = ToValue
 
 
-        For i As Integer = Value.Value + ChangeStep To ToValue Step ChangeStep
+        For i As Integer = Value.Value + ChangeStep To ToValue + ChangeStep Step ChangeStep
 
             ' Both branches reduce to ToValue - Value.Value, the signed distance left.
             ' Example: 9 toward 10 gives 1, and 9 toward 0 gives -9.
@@ -235,6 +235,7 @@ Public Class Animation
 
                                If i = ToValue Then
                                    t.Dispose()
+                                   Value.Value = ToValue
 
                                    Return
                                End If
