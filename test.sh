@@ -2,7 +2,7 @@
 # Builds every project in ElroDor.sln, then runs the xunit tests under Mono inside a virtual display.
 set -euo pipefail
 cd "$(dirname "$0")"
-dotnet build ElroDor.sln -nologo -v q
+dotnet build ElroDor.sln -nologo -v q -clp:ErrorsOnly
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 export MONO_IOMAP=all
 out=$(mktemp)

@@ -52,6 +52,8 @@ Public Class FileSplitter
         If [end] = 0 Then
             [end] = srcstream.Length
         End If
+        ' The first read is capped too, so a portion shorter than the buffer stops at [end].
+        If bufsize > [end] - start Then bufsize = CInt([end] - start)
         srcstream.Seek(start, SeekOrigin.Begin)
         counter = 0
 

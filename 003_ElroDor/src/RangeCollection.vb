@@ -55,7 +55,7 @@ Friend Class RangeCollection
         Dim counter As Integer = 0
         For Each rng As Range In Me
             arr(counter, 0) = rng.Start
-            arr(Math.Max(Interlocked.Increment(counter), counter - 1), 1) = rng.[End]
+            arr(Math.Min(Interlocked.Increment(counter), counter - 1), 1) = rng.[End]
 
         Next
 
