@@ -52,7 +52,8 @@ Public Class FileSplitter
         If [end] = 0 Then
             [end] = srcstream.Length
         End If
-        ' The first read is capped too, so a portion shorter than the buffer stops at [end].
+        ' The first read is capped too, so a portion shorter than the buffer stops at [end]. A start
+        ' beyond [end] gives a negative size, and the first Read throws into the Catch below.
         If bufsize > [end] - start Then bufsize = CInt([end] - start)
         srcstream.Seek(start, SeekOrigin.Begin)
         counter = 0
@@ -98,8 +99,8 @@ Public Class FileSplitter
 
                 RaiseEvent SplitProgressUpdated(Me, New ProgressEventArgs With {.OverallProgress = progress, .CurrentProgress = counterFile})
 
-                ' A negative size means the read already passed [end], e.g. when start lies beyond
-                ' [end]. The Catch below swallows any exception, so Finally still closes both
+                ' A negative size means the read already passed [end]. The Catch below swallows any
+                ' exception, so Finally still closes both
                 ' streams and returns the written length.
                 If bufsize < 0 Then
                     Throw New ArgumentException("The number of parts is too much for this file size.")
