@@ -575,7 +575,7 @@ Friend Class BlurBehind
     End Function
 
     <DllImport("User32")> _
-    Public Shared Function GetClientRect(ByVal hWnd As IntPtr, ByVal lpRect As CoreNativeMethods.RECT) As Integer
+    Public Shared Function GetClientRect(ByVal hWnd As IntPtr, ByRef lpRect As CoreNativeMethods.RECT) As Integer
     End Function
 
 #End Region
