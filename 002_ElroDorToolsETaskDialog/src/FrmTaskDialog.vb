@@ -161,8 +161,10 @@ Public Class FrmTaskDialog
     Private Sub LayoutRows()
         Dim Y As Integer = 10
         For Each Row As Control In Rows
-            Row.Visible = Not (Row Is ExpandedLabel AndAlso Not Expanded)
-            If Row Is ExpandedLabel AndAlso Not Expanded Then Continue For
+            ' Read back, Visible would be False for every row until the form is shown.
+            Dim Shown As Boolean = Row IsNot ExpandedLabel OrElse Expanded
+            Row.Visible = Shown
+            If Not Shown Then Continue For
             Row.Top = Y
             Y += Row.Height + 6
         Next
