@@ -111,6 +111,18 @@ Public Class ETaskDialogTests
     End Sub
 
     <Fact>
+    Public Sub ADialogWithoutAMainInstructionShowsItsProgressBar()
+        Dim Dlg As New ETaskDialog With {.ForceEmulationMode = True, .Content = "Copying", .ShowProgressBar = True, .ProgressBarPosition = 40}
+        Dim Position As Integer = -1
+        PlayUser(Sub(F)
+                     Position = Find(Of RTLProgressBar)(F).Value
+                     F.Close()
+                 End Sub)
+        Assert.Equal(2, Dlg.Show().ButtonId)
+        Assert.Equal(40, Position)
+    End Sub
+
+    <Fact>
     Public Sub GetTaskDialogMapsTheProperties()
         Dim Dlg = NewDialog()
         Dlg.Buttons = TaskDialogButton.Yes Or TaskDialogButton.No

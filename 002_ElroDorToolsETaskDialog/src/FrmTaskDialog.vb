@@ -79,8 +79,12 @@ Public Class FrmTaskDialog
             Body.Controls.Add(New PictureBox With {.Image = Methods.ResizeBitmap(IconImage(CommonIcon), 32, 32), .Bounds = New Rectangle(10, 10, 32, 32)})
             Indent = 52
         End If
-        AddLabel(MainInstruction, Indent).Font = New Font(Font.FontFamily, 12, FontStyle.Bold)
+        If Not String.IsNullOrEmpty(MainInstruction) Then AddLabel(MainInstruction, Indent).Font = New Font(Font.FontFamily, 12, FontStyle.Bold)
         AddLabel(Content, Indent)
+        If ParentDialog.ShowProgressBar OrElse ParentDialog.ShowMarqueeProgressBar Then
+            AddRow(New RTLProgressBar With {.Minimum = ParentDialog.ProgressBarMinRange, .Maximum = ParentDialog.ProgressBarMaxRange, .Value = ParentDialog.ProgressBarPosition,
+                                            .Style = If(ParentDialog.ShowMarqueeProgressBar, ProgressBarStyle.Marquee, ProgressBarStyle.Blocks), .Size = New Size(ClientSize.Width - Indent - 10, 15)}, Indent)
+        End If
         For Each Radio As CustomButton In If(RadioButtons, {})
             Radios.Add(New RadioButton With {.Text = Radio.Text, .AutoSize = True, .Checked = Radio.Id = InitialRadioButtonId})
             AddRow(Radios.Last, Indent)
