@@ -121,6 +121,10 @@ Namespace Global.ElroDor.Tools.TaskDialogTools
         Private NavigatedByClick As Boolean
         Private Callback As TaskDialogCallback
         ''' <summary>
+        ''' The page navigated to, held so that its Callback stays alive while the dialog calls it.
+        ''' </summary>
+        Private NextPage As TaskDialog
+        ''' <summary>
         ''' Native memory of this dialog and of every page navigated to from it, freed when Show ends.
         ''' </summary>
         Private Allocated As New List(Of IntPtr)
@@ -156,6 +160,7 @@ Namespace Global.ElroDor.Tools.TaskDialogTools
         ''' </summary>
         Public Sub Navigate(ByVal NextDialog As TaskDialog)
             NextDialog.Allocated = Allocated
+            NextPage = NextDialog
             Dim Config As TASKDIALOGCONFIG = NextDialog.GetConfig(IntPtr.Zero)
             Dim Block As IntPtr = Alloc(Marshal.SizeOf(Config))
             Marshal.StructureToPtr(Config, Block, False)
