@@ -32,10 +32,41 @@ Public Class AnimationMakerTests
     End Sub
 
     <Fact>
+    Public Sub BackgroundIntegerAnimationRestartsOnceFromAValueSetMeanwhile()
+        Dim M As New Meter With {.Level = 0}
+        Dim T = Anim.BackgroundIntegerAnimation(M, "Level", 40, 40)
+        PumpUntil(Function() M.Level = 5)
+        M.Level = 32
+        PumpUntil(Function() M.Level = 40)
+        Assert.Equal(40, M.Level)
+        ' Each tick reads the member a few times; handlers left on the timer would multiply that.
+        Assert.InRange(M.Reads, 1, 400)
+    End Sub
+
+    Public Class Meter
+        Private Value As Integer
+        Public Property Reads As Integer
+        Public Property Level As Integer
+            Get
+                Reads += 1
+                Return Value
+            End Get
+            Set(Value As Integer)
+                Me.Value = Value
+            End Set
+        End Property
+    End Class
+
+    <Fact>
     Public Sub DoubleAnimationFadesAForm()
         Using F As New Form With {.Opacity = 1.0}
             Anim.DoubleAnimation(F, "Opacity", 0.5, 50, 0.01, 2)
             Assert.Equal(0.5, F.Opacity, 2)
+            ' Ten steps of 0.05 take the whole Duration, not a fifth of it.
+            Dim Watch = Stopwatch.StartNew()
+            Anim.DoubleAnimation(F, "Opacity", 1.0, 500, 0.05, 2)
+            Assert.Equal(1.0, F.Opacity, 2)
+            Assert.InRange(Watch.ElapsedMilliseconds, 400, 2000)
         End Using
     End Sub
 

@@ -119,7 +119,7 @@ Public Class Animation
 
             ' Snaps to ToValue when less than one step remains and the next step would not
             ' land on it exactly. Example: 0 to 10 with EachTimeChange 3 writes 3, 6, 9, then
-            ' 10 here, because the For loop alone stops at 9.
+            ' 10 here, on the loop's one step past ToValue (12), which is never written.
             If Not i + ChangeStep = ToValue Then
                 If GoMore Then
                     Value.Value = ToValue
@@ -207,7 +207,7 @@ Public Class Animation
 
         ' The lambda captures i, Pointer, Percent and GoMore. Every call, including each
         ' restart, keeps its own progress in its own closure.
-        AddHandler t.Tick, Sub(sender As Object, e As EventArgs)
+        Dim OnTick As EventHandler = Sub(sender As Object, e As EventArgs)
 
                                Percent = If(Value.Value < ToValue, If(Value.Value < ToValue, _
                                                                       ToValue - Value.Value, _
@@ -242,11 +242,12 @@ Public Class Animation
 
 
                                ' Same outside-change check as IntegerAnimation. This timer is
-                               ' disposed and a new run starts from the current value with
-                               ' Duration - Pointer left.
+                               ' disposed, this handler is detached from it, and a new run
+                               ' starts on it from the current value with Duration - Pointer left.
                                If Not PlayAnimationWithAnyValue AndAlso _
                                    Not CallByName(ParentClass, MemberName, CallType.Get) = i - ChangeStep Then
                                    t.Dispose()
+                                   RemoveHandler t.Tick, OnTick
                                    BackgroundIntegerAnimation(ParentClass, MemberName, ToValue, Duration - Pointer, EachTimeChange,
                                                               t)
                                    Return
@@ -258,6 +259,7 @@ Public Class Animation
 
 
                            End Sub
+        AddHandler t.Tick, OnTick
 
         Return t
     End Function
@@ -315,9 +317,10 @@ Public Class Animation
         Pointer = 10 ^ Str(EachStep).Substring(Str(EachStep).LastIndexOf(".") + 1).Length()
 
         If Value - ToValue = 0 Then Return
-        ' The distance is measured in units of the last decimal digit of EachStep. Example: 0
-        ' to 1 in 1000 ms with EachStep 0.001 gives 1000 / (1 * 1000) = 1 ms.
-        EachSleep = Duration / If(Value < ToValue, (ToValue - Value) * Pointer, (Value - ToValue) * Pointer)
+        ' The distance is measured in units of the last decimal digit of EachStep, and each
+        ' step covers EachStep * Pointer of them. Example: 0 to 1 in 1000 ms with EachStep
+        ' 0.005 gives 1000 / (1 * 1000) * 5 = 5 ms.
+        EachSleep = Duration / If(Value < ToValue, (ToValue - Value) * Pointer, (Value - ToValue) * Pointer) * (EachStep * Pointer)
         ChangeStep = If(Value < ToValue, EachStep, (-EachStep))
 
         Argument = New AnimationArgument(Of Double)
