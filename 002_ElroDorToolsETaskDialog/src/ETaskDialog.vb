@@ -139,6 +139,7 @@ Public Class ETaskDialog
 			' GetTaskDialog always sets CanBeMinimized to False, so the owner handle is passed
 			' here.
 			Dim res As Results = td.Show(If(td.CanBeMinimized, Nothing, OwnerHandle))
+			CurrentVtd = Nothing
 			RaiseEvent OnTaskDialogClosed(Nothing, EventArgs.Empty)
 			' The native path raises OnTaskDialogClosed itself and returns early; the emulated
 			' path reaches the raise at the end, so each path raises it once.
@@ -193,8 +194,10 @@ Public Class ETaskDialog
 					Show = New Results(td.CommandLinkClickedIndex, td.RadioButtonIndex, td.VerificationCheckBoxChecked)
 				End If
 			Finally
-				' The form is disposed even if building or showing it throws.
+				' The form is disposed even if building or showing it throws, and a later
+				' Navigate no longer reaches it.
 				If td IsNot Nothing Then td.Dispose()
+				CurrentTd = Nothing
 			End Try
 		End If
 
@@ -283,8 +286,9 @@ Public Class ETaskDialog
 		Res.ProgressBarMaxRange = ProgressBarMaxRange
 		Res.ProgressBarMinRange = ProgressBarMinRange
 		Res.ProgressBarState = ProgressBarState
-		' The click handler is attached only when custom buttons exist to dispatch to.
-		If DialogButtons IsNot Nothing Then AddHandler Res.ButtonClick, AddressOf OnButtonClicked
+		' The click handler is attached always, so that subscribers hear the common buttons too,
+		' as in the emulated form.
+		AddHandler Res.ButtonClick, AddressOf OnButtonClicked
 		Return Res
 	End Function
 

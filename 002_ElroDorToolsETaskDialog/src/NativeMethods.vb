@@ -23,7 +23,10 @@ Friend NotInheritable Class NativeMethods
 
     Friend Enum CustomDrawDrawStage As Integer
         CDDS_PREPAINT = 1
+        CDDS_POSTPAINT = 2
     End Enum
+
+    Friend Const CDRF_NOTIFYPOSTPAINT As Integer = &H10
 
     Private Sub New()
     End Sub

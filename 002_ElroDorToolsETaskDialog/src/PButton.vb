@@ -12,10 +12,13 @@ Public Class PButton : Inherits Button
         If m.Msg = 8270 Then
             Dim customdraw As NativeMethods.NMCUSTOMDRAW = CType(Marshal.PtrToStructure(m.LParam, GetType(NativeMethods.NMCUSTOMDRAW)), NativeMethods.NMCUSTOMDRAW)
 
-            ' Only the pre-paint stage repaints, so each draw cycle paints the image once.
+            ' The pre-paint stage asks for the post-paint one, and only that stage repaints, so
+            ' each draw cycle paints the image once, over the face the control has drawn.
             If customdraw.dwDrawStage = NativeMethods.CustomDrawDrawStage.CDDS_PREPAINT Then
+                m.Result = New IntPtr(NativeMethods.CDRF_NOTIFYPOSTPAINT)
+            ElseIf customdraw.dwDrawStage = NativeMethods.CustomDrawDrawStage.CDDS_POSTPAINT Then
                 Dim g As Graphics = Graphics.FromHdc(customdraw.hdc)
-                Dim e As PaintEventArgs = New PaintEventArgs(g, Bounds)
+                Dim e As PaintEventArgs = New PaintEventArgs(g, ClientRectangle)
 
                 OnPaint(e)
 
