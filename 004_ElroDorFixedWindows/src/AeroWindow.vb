@@ -578,6 +578,10 @@ Friend Class BlurBehind
     Public Shared Function GetClientRect(ByVal hWnd As IntPtr, ByRef lpRect As CoreNativeMethods.RECT) As Integer
     End Function
 
+    <DllImport("Gdi32")> _
+    Public Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
+
 #End Region
 
 
@@ -620,8 +624,12 @@ Friend Class BlurBehind
             Return m_rcBlur
         End Get
         Set(ByVal value As CoreNativeMethods.RECT)
-            ' Setting a rectangle creates a GDI region and applies it through HRegion.
-            HRegion = CreateRectRgn(value.left, value.top, value.right, value.bottom)
+            ' Setting a rectangle creates a GDI region and applies it through HRegion. The region
+            ' it replaces, or the new one when HRegion does not take it, is then deleted.
+            Dim Region As IntPtr = CreateRectRgn(value.left, value.top, value.right, value.bottom)
+            Dim Previous As IntPtr = m_hRgn
+            HRegion = Region
+            DeleteObject(If(m_hRgn = Region, Previous, Region))
 
             m_rcBlur = value
         End Set
