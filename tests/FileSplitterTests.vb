@@ -44,11 +44,11 @@ Public Class FileSplitterTests
 
     <Fact>
     Public Sub SplitIntoACountOfPartsToACustomPrefix()
-        Dim Src = MakeFile("data.bin", 3000)
+        Dim Src = MakeFile("data.bin", 3001)
         Dim Prefix = Path.Combine(Folder, "out", "piece")
         Directory.CreateDirectory(Path.GetDirectoryName(Prefix))
         ' The part size that MainWindow.GetSplitSize computes for three parts.
-        Dim SplitSize As Integer = New FileInfo(Src).Length / 3
+        Dim SplitSize As Integer = Math.Ceiling(New FileInfo(Src).Length / 3)
         Tools.Split(Src, Prefix, SplitSize)
         Assert.Equal({"piece.001", "piece.002", "piece.003"}, Directory.GetFiles(Path.GetDirectoryName(Prefix)).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray)
         Assert.Equal(File.ReadAllBytes(Src), File.ReadAllBytes(Prefix & ".001").Concat(File.ReadAllBytes(Prefix & ".002")).Concat(File.ReadAllBytes(Prefix & ".003")).ToArray)
@@ -62,6 +62,11 @@ Public Class FileSplitterTests
         File.Delete(Src)
         Tools.Join(Src & ".001")
         Assert.Equal(Original, File.ReadAllBytes(Src))
+        ' Without its first numbered piece, the merge is refused before any output is made.
+        File.Delete(Src)
+        File.Delete(Src & ".001")
+        Assert.Throws(Of FileNotFoundException)(Sub() Tools.Join(Src & ".002"))
+        Assert.False(File.Exists(Src))
     End Sub
 
     <Fact>
@@ -108,6 +113,9 @@ Public Class FileSplitterTests
         ' End 0 means the end of the file.
         Assert.Equal(19900L, Tools.Cut(Src, Portion, 100, 0))
         Assert.Equal(Slice(Src, 100, 19900), File.ReadAllBytes(Portion))
+        ' A start past the end is reported to the caller, not dropped as an empty cut.
+        Assert.ThrowsAny(Of ArgumentException)(Function() Tools.Cut(Src, Portion, 300, 100))
+        Assert.False(File.Exists(Portion))
     End Sub
 
     <Fact>

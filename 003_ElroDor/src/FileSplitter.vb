@@ -7,8 +7,8 @@ Imports System.Threading
 Public Class FileSplitter
     ''' <summary>
     ''' This collects MergeFileName.001, .002 and so on from its folder. The numbering must be
-    ''' contiguous: the first missing number ends the list. If .001 is missing, the result is
-    ''' Nothing.
+    ''' contiguous: the first missing number ends the list. If .001 is missing,
+    ''' FileNotFoundException names it, before any output is created.
     ''' </summary>
     Private Function getMergeFiles(ByVal MergeFileName As String) As String()
         Dim intIndex As Int16
@@ -30,6 +30,7 @@ Public Class FileSplitter
 
         Loop
 
+        If strFiles Is Nothing Then Throw New FileNotFoundException("The first part doesn't exist.", MergeFileName & ".001")
         Return strFiles
 
     End Function
@@ -40,20 +41,27 @@ Public Class FileSplitter
                         ByVal bufsize As Integer,
                         ByRef counter As Integer,
                         Optional ByVal StartProgress As Integer = 0,
-                        Optional ByRef LastProgress As Double = 0, Optional ByVal SpliSize As Integer = 0) As Long
+                        Optional ByRef LastProgress As Double = 0, Optional ByVal SpliSize As Long = 0) As Long
         ' The buffer is capped at the part size so that one read cannot carry more than a part.
         If SpliSize > 0 AndAlso bufsize > SpliSize Then bufsize = SpliSize
 
         Dim buf(0 To bufsize - 1) As Byte              'buffer for content transmission
         Dim srcstream As New BufferedStream(File.OpenRead(src), bufsize)
-        Dim deststream As New BufferedStream(File.Create(dest), bufsize)
+        Dim deststream As BufferedStream
+        ' The source is closed again when the destination cannot be created.
+        Try
+            deststream = New BufferedStream(File.Create(dest), bufsize)
+        Catch
+            srcstream.Close()
+            Throw
+        End Try
         Dim result As Long                        'Ergebnis: Zielgröße
 
         If [end] = 0 Then
             [end] = srcstream.Length
         End If
         ' The first read is capped too, so a portion shorter than the buffer stops at [end]. A start
-        ' beyond [end] gives a negative size, and the first Read throws into the Catch below.
+        ' beyond [end] gives a negative size, and the first Read throws to the caller.
         If bufsize > [end] - start Then bufsize = CInt([end] - start)
         srcstream.Seek(start, SeekOrigin.Begin)
         counter = 0
@@ -67,10 +75,11 @@ Public Class FileSplitter
 
         ' This is the overall percent per full block of the whole source. E.g. 1,000,000 bytes in
         ' 8192-byte blocks gives 122 steps of about 0.82 percent.
-        Step_ = Floor(FileSize(src) / bufsize)
+        ' A source shorter than one block counts as one step.
+        Step_ = Max(1, Floor(FileSize(src) / bufsize))
         percent = 100 / Step_
 
-        StepFile = Floor(SpliSize / bufsize)
+        StepFile = Floor(([end] - start) / bufsize)
         percentFile = 100 / StepFile
 
         counterFile = 0
@@ -99,9 +108,9 @@ Public Class FileSplitter
 
                 RaiseEvent SplitProgressUpdated(Me, New ProgressEventArgs With {.OverallProgress = progress, .CurrentProgress = counterFile})
 
-                ' A negative size means the read already passed [end]. The Catch below swallows any
-                ' exception, so Finally still closes both
-                ' streams and returns the written length.
+                ' A negative size means the read already passed [end]. The Catch below passes any
+                ' exception on to the caller, and Finally still closes both
+                ' streams.
                 If bufsize < 0 Then
                     Throw New ArgumentException("The number of parts is too much for this file size.")
                 End If
@@ -111,6 +120,7 @@ Public Class FileSplitter
                 System.Windows.Forms.Application.DoEvents()
             End While
         Catch ex As Exception
+            Throw
         Finally
             ' Overall progress is handed back so the next part's progress starts where this one
             ' ended.
@@ -206,6 +216,7 @@ Public Class FileSplitter
                 srcstream.Seek(phase, SeekOrigin.Begin)
             End Try
         Loop While numread <> 0
+        srcstream.Close()
 
         ' The result is never an empty array: with no ranges, a single (0, 0) row is returned.
         If list.Count = 0 Then
@@ -240,8 +251,8 @@ Public Class FileSplitter
         ' Increment returns the new counter, so parts are numbered .001, .002 and so on. Splitting
         ' goes on while Cut wrote exactly splitsize bytes. A 2500-byte file with splitsize 1000
         ' gives 1000, 1000 and 500. A 2000-byte file makes a third, empty call whose file Cut
-        ' deletes. CInt(splitsize) throws OverflowException above Integer.MaxValue.
-        While (Cut(src, dest & "." & Format(Math.Max(Interlocked.Increment(filecounter), filecounter - 1), "000"), start, splitEnd, bufsize, counter, CInt(LastProgress), LastProgress, CInt(splitsize)) = splitsize)
+        ' deletes.
+        While (Cut(src, dest & "." & Format(Math.Max(Interlocked.Increment(filecounter), filecounter - 1), "000"), start, splitEnd, bufsize, counter, CInt(LastProgress), LastProgress, splitsize) = splitsize)
 
             start = splitEnd
             splitEnd = splitEnd + splitsize
@@ -290,54 +301,60 @@ Public Class FileSplitter
             dest = dest & "Untitled"
         End Try
         deststream = New BufferedStream(File.Create(dest), bufsize)
+        ' A missing or unreadable part ends the join with its exception, after Finally has closed
+        ' the streams.
+        Try
 
-        Dim tempfile As String             'temp file
-        Dim TotalFileLength As Double = 0
+            Dim tempfile As String             'temp file
+            Dim TotalFileLength As Double = 0
 
-        For Each tempfile In src
-            TotalFileLength = TotalFileLength + FileSize(tempfile)
-        Next
+            For Each tempfile In src
+                TotalFileLength = TotalFileLength + FileSize(tempfile)
+            Next
 
-        ' This is the overall percent per full block of all parts. E.g. 819200 bytes in 8192-byte
-        ' blocks gives 100 blocks of 1 percent.
-        Step_ = 100.0 / (Floor(TotalFileLength) / bufsize)
+            ' This is the overall percent per full block of all parts. E.g. 819200 bytes in 8192-byte
+            ' blocks gives 100 blocks of 1 percent.
+            Step_ = 100.0 / (Floor(TotalFileLength) / bufsize)
 
-        For Each tempfile In src
-            ' The previous part's loop leaves bufsize at 0, the result of its final Read, so it
-            ' must be reset here or every later part would read nothing.
-            bufsize = bufsizeOriginal
-            srcstream = New BufferedStream(File.OpenRead(tempfile), bufsize) 'open a file to read
+            For Each tempfile In src
+                ' The previous part's loop leaves bufsize at 0, the result of its final Read, so it
+                ' must be reset here or every later part would read nothing.
+                bufsize = bufsizeOriginal
+                srcstream = New BufferedStream(File.OpenRead(tempfile), bufsize) 'open a file to read
 
 
-            valueFile = 0
+                valueFile = 0
 
-            While (InlineAssignHelper(bufsize, srcstream.Read(buf, 0, bufsize))) <> 0 'while there is content to read
+                While (InlineAssignHelper(bufsize, srcstream.Read(buf, 0, bufsize))) <> 0 'while there is content to read
 
-                'Calculate percent of current temp file
-                Dim StepFile = Floor(FileSize(tempfile) / bufsize)
-                ' The per-part step uses the length of the latest read, so a short last read
-                ' changes it.
-                percentFile = 100.0 / StepFile
+                    'Calculate percent of current temp file
+                    Dim StepFile = Floor(FileSize(tempfile) / bufsize)
+                    ' The per-part step uses the length of the latest read, so a short last read
+                    ' changes it.
+                    percentFile = 100.0 / StepFile
 
-                counter = srcstream.Position * 100 \ srcstream.Length
+                    counter = srcstream.Position * 100 \ srcstream.Length
 
-                deststream.Write(buf, 0, bufsize)               'write it to the output file
+                    deststream.Write(buf, 0, bufsize)               'write it to the output file
 
-                valueFile = valueFile + percentFile
-                value = value + Step_
-                RaiseEvent JoinProgressUpdated(Me, New ProgressEventArgs With {.OverallProgress = value, .CurrentProgress = valueFile})
+                    valueFile = valueFile + percentFile
+                    value = value + Step_
+                    RaiseEvent JoinProgressUpdated(Me, New ProgressEventArgs With {.OverallProgress = value, .CurrentProgress = valueFile})
 
-            End While
+                End While
 
-            srcstream.Close()
+                srcstream.Close()
 
-            ' The current part is forced to 100 when done, since the summed steps need not land on
-            ' 100.
-            RaiseEvent JoinProgressUpdated(Me, New ProgressEventArgs With {.OverallProgress = value, .CurrentProgress = 100})
+                ' The current part is forced to 100 when done, since the summed steps need not land on
+                ' 100.
+                RaiseEvent JoinProgressUpdated(Me, New ProgressEventArgs With {.OverallProgress = value, .CurrentProgress = 100})
 
-        Next
+            Next
 
-        deststream.Close()
+        Finally
+            If srcstream IsNot Nothing Then srcstream.Close()
+            deststream.Close()
+        End Try
 
         RaiseEvent JoinProgressUpdated(Me, New ProgressEventArgs With {.OverallProgress = 100, .CurrentProgress = 100})
 

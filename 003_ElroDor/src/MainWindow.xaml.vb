@@ -11,18 +11,20 @@ Partial Public Class MainWindow : Inherits AeroWindow
     Private WithEvents FileTools As FileSplitter = New FileSplitter
     ''' <summary>
     ''' A Thread object can be started only once. SplitFinish and MergeFinish therefore replace
-    ''' SThread and MThread with fresh threads after every run, including after Cancel.
+    ''' SThread and MThread with fresh threads after every run, including after Cancel. They are
+    ''' background threads, so closing the window ends a running or paused split or merge.
     ''' </summary>
-    Private SThread As New Thread(New ParameterizedThreadStart(AddressOf Split))
-    Private MThread As New Thread(New ParameterizedThreadStart(AddressOf Merge))
+    Private SThread As New Thread(New ParameterizedThreadStart(AddressOf Split)) With {.IsBackground = True}
+    Private MThread As New Thread(New ParameterizedThreadStart(AddressOf Merge)) With {.IsBackground = True}
     Private TmpBackground As Brush
     ''' <summary>
     ''' This is the backing list for Msf. Its order is the merge order passed to Join.
     ''' </summary>
     Private sourses As New List(Of Sourse)
     ''' <summary>
-    ''' Runs on SThread. Controls are touched only through Dispatcher.Invoke. ArgumentException
-    ''' messages from FileTools.Split are shown to the user after the UI is reset.
+    ''' Runs on SThread. Controls are touched only through Dispatcher.Invoke. The message of any
+    ''' error from FileTools.Split is shown to the user after the UI is reset; an abort by Cancel
+    ''' is not an error.
     ''' </summary>
     Private Sub Split(ByVal SplitArgument As SplitArgument)
         Try
@@ -31,7 +33,7 @@ Partial Public Class MainWindow : Inherits AeroWindow
             ' blocking message box is open on the worker thread.
             Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Action(AddressOf SplitFinish))
             MessageBox.Show("The file has been splited.", "Complete Spliting", MessageBoxButton.OK, MessageBoxImage.Information)
-        Catch e As ArgumentException
+        Catch e As Exception When Not TypeOf e Is ThreadAbortException
             Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Action(AddressOf SplitFinish))
             MessageBox.Show(e.Message, Forms.Application.ProductName, MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
@@ -41,21 +43,26 @@ Partial Public Class MainWindow : Inherits AeroWindow
     ''' UI the same way Split does.
     ''' </summary>
     Private Sub Merge(ByVal MergeArgument As MergeArgument)
-        If MergeArgument.IsAllParts = True Then
-            If MergeArgument.IsOutput = False Then
-                FileTools.Join(MergeArgument.Sourses)
+        Try
+            If MergeArgument.IsAllParts = True Then
+                If MergeArgument.IsOutput = False Then
+                    FileTools.Join(MergeArgument.Sourses)
+                Else
+                    FileTools.Join(MergeArgument.Output, MergeArgument.Sourses)
+                End If
             Else
-                FileTools.Join(MergeArgument.Output, MergeArgument.Sourses)
+                If MergeArgument.IsOutput = False Then
+                    FileTools.Join(MergeArgument.Sourse)
+                Else
+                    FileTools.Join(MergeArgument.Sourse, MergeArgument.Output)
+                End If
             End If
-        Else
-            If MergeArgument.IsOutput = False Then
-                FileTools.Join(MergeArgument.Sourse)
-            Else
-                FileTools.Join(MergeArgument.Sourse, MergeArgument.Output)
-            End If
-        End If
-        Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Action(AddressOf MergeFinish))
-        MessageBox.Show("The parts have been merged.", "Complete Merging", MessageBoxButton.OK, MessageBoxImage.Information)
+            Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Action(AddressOf MergeFinish))
+            MessageBox.Show("The parts have been merged.", "Complete Merging", MessageBoxButton.OK, MessageBoxImage.Information)
+        Catch e As Exception When Not TypeOf e Is ThreadAbortException
+            Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Action(AddressOf MergeFinish))
+            MessageBox.Show(e.Message, Forms.Application.ProductName, MessageBoxButton.OK, MessageBoxImage.Error)
+        End Try
     End Sub
     ''' <summary>
     ''' The storyboard finds its target by Control.Name inside a NameScope set on the control
@@ -69,6 +76,10 @@ Partial Public Class MainWindow : Inherits AeroWindow
         NewAnimation.To = [To]
         NewAnimation.Duration = New Duration(TimeSpan.FromSeconds(Duration))
         NewAnimation.AutoReverse = AutoReserve
+        ' The animation lets go of the property when it ends, and the property keeps the end value
+        ' set here as its own, so values set later show.
+        NewAnimation.FillBehavior = FillBehavior.Stop
+        Control.SetValue([Property], If(AutoReserve, From, [To]))
         Storyboard.SetTargetName(NewAnimation, Control.Name)
         Dim a As New PropertyPath([Property])
         Storyboard.SetTargetProperty(NewAnimation, a)
@@ -119,8 +130,8 @@ Partial Public Class MainWindow : Inherits AeroWindow
     ''' <summary>
     ''' Returns bytes per part as an Integer, so the largest part is 2147483647 bytes. For example,
     ''' 3 GB is 3 × 1073741824 = 3221225472, which throws OverflowException. The spinner is then
-    ''' reset to 0 and 0 is returned. In count mode the size is rounded to the nearest byte, so 1000
-    ''' bytes over 3 parts gives 333. A result of 0 means "not set" to every caller.
+    ''' reset to 0 and 0 is returned. In count mode the size is rounded up to the next byte, so 1000
+    ''' bytes over 3 parts gives 334, and no fourth part. A result of 0 means "not set" to every caller.
     ''' </summary>
     Private Function GetSplitSize()
         Dim SplitSize As Integer
@@ -132,7 +143,7 @@ Partial Public Class MainWindow : Inherits AeroWindow
                 If NOP = 0 Then Return 0
                 ' This reads the source file's size, so callers must first check that TSrcS.Text
                 ' exists, as Button1_Click and UpdateStatus do.
-                SplitSize = FileTools.FileSize(TSrcS.Text) / NOP
+                SplitSize = Math.Ceiling(FileTools.FileSize(TSrcS.Text) / NOP)
             End If
             Return SplitSize
         Catch e As OverflowException
@@ -187,7 +198,7 @@ Partial Public Class MainWindow : Inherits AeroWindow
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button3.Click
         Dim SaveDialog As New Forms.SaveFileDialog
         SaveDialog.OverwritePrompt = False
-        If IO.File.Exists(TSrcS.Text) Then
+        If IO.File.Exists(TSrcS.Text) AndAlso IO.Path.HasExtension(TSrcS.Text) Then
             Dim Sourse As New IO.FileInfo(TSrcS.Text)
             ' The source file's extension becomes the first filter. For example, "movie.mkv" gives
             ' "MKV Files(*.mkv)|*.mkv|All Files (*.*)|*.*".
@@ -429,14 +440,16 @@ Partial Public Class MainWindow : Inherits AeroWindow
         BtnCancel.IsEnabled = False
         ChangeProgressValue(SCProgressBar, 0, 0.5)
         ChangeProgressValue(SOProgressBar, 0, 0.5)
-        SThread = New Thread(New ParameterizedThreadStart(AddressOf Split))
+        SThread = New Thread(New ParameterizedThreadStart(AddressOf Split)) With {.IsBackground = True}
+        UpdateSplitingPriority()
     End Sub
     Private Sub MergeFinish()
         BtnMerge.Content = "Merge"
         BtnCancelM.IsEnabled = False
         ChangeProgressValue(MCProgressBar, 0, 0.5)
         ChangeProgressValue(MOProgressBar, 0, 0.5)
-        MThread = New Thread(New ParameterizedThreadStart(AddressOf Merge))
+        MThread = New Thread(New ParameterizedThreadStart(AddressOf Merge)) With {.IsBackground = True}
+        UpdateMergingPriority()
     End Sub
 #End Region
 #Region "Spliting"
@@ -445,6 +458,8 @@ Partial Public Class MainWindow : Inherits AeroWindow
     ''' instead.
     ''' </summary>
     Private Sub BtnCancel_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles BtnCancel.Click
+        ' A paused worker is resumed first, since a suspended thread cannot be aborted.
+        If (SThread.ThreadState And ThreadState.Suspended) <> 0 Then SThread.Resume()
         SThread.Abort()
         SplitFinish()
     End Sub
@@ -535,6 +550,7 @@ Partial Public Class MainWindow : Inherits AeroWindow
     ''' As with splitting, the aborted worker never calls MergeFinish, so it is called here.
     ''' </summary>
     Private Sub BtnCancelM_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles BtnCancelM.Click
+        If (MThread.ThreadState And ThreadState.Suspended) <> 0 Then MThread.Resume()
         MThread.Abort()
         MergeFinish()
     End Sub
@@ -605,7 +621,8 @@ Partial Public Class MainWindow : Inherits AeroWindow
         Dim SelectedIndex As Integer = Msf.SelectedIndex
         Dim SelectedSourses(Msf.SelectedItems.Count - 1) As Sourse
         Msf.SelectedItems.CopyTo(SelectedSourses, 0)
-        For Each File As Sourse In SelectedSourses
+        ' The top part moves first, so a part moved into another's row is not moved back.
+        For Each File As Sourse In SelectedSourses.OrderBy(Function(S) sourses.IndexOf(S))
             Dim FileIndex As Integer = Msf.Items.IndexOf(File)
             If FileIndex = 0 Then Continue For
             Dim File2 As Sourse = Msf.Items.Item(FileIndex)
@@ -624,7 +641,8 @@ Partial Public Class MainWindow : Inherits AeroWindow
         Dim SelectedIndex As Integer = Msf.SelectedIndex
         Dim SelectedSourses(Msf.SelectedItems.Count - 1) As Sourse
         Msf.SelectedItems.CopyTo(SelectedSourses, 0)
-        For Each File As Sourse In SelectedSourses
+        ' The bottom part moves first, so a part moved into another's row is not moved back.
+        For Each File As Sourse In SelectedSourses.OrderByDescending(Function(S) sourses.IndexOf(S))
             Dim FileIndex As Integer = Msf.Items.IndexOf(File)
             If FileIndex = sourses.Count - 1 Then Continue For
             Dim File2 As Sourse = Msf.Items.Item(FileIndex)
