@@ -61,7 +61,7 @@ Public Class Animation
                            Optional ByVal EachTimeChange As Integer = 1)
 
         Dim ChangeStep As Integer, EachSleep As Integer, _
-            GoMore As Boolean, Percent As Integer, Pointer As Integer
+            GoMore As Boolean, Remaining As Integer, Elapsed As Integer
         Dim Argument As AnimationArgument(Of Integer)
 
         Dim Value As New StringMember(Of Integer)
@@ -103,7 +103,7 @@ Public Class Animation
 
             ' Both branches reduce to ToValue - Value.Value, the signed distance left.
             ' Example: 9 toward 10 gives 1, and 9 toward 0 gives -9.
-            Percent = If(Value.Value < ToValue, If(Value.Value < ToValue, _
+            Remaining = If(Value.Value < ToValue, If(Value.Value < ToValue, _
                                                    ToValue - Value.Value, _
                                                    Value.Value - ToValue), _
                          If(Value.Value < ToValue, _
@@ -111,9 +111,9 @@ Public Class Animation
                             Value.Value - ToValue) * -1)
 
             If ChangeStep < 0 Then
-                GoMore = Percent > ChangeStep
+                GoMore = Remaining > ChangeStep
             Else
-                GoMore = Percent < ChangeStep
+                GoMore = Remaining < ChangeStep
             End If
 
 
@@ -129,12 +129,12 @@ Public Class Animation
 
             ' If the member no longer holds the value written last (i - ChangeStep), something
             ' else changed it. The animation then restarts from the new value with the time
-            ' left. Pointer adds up planned sleeps, not measured time. Setting
+            ' left. Elapsed adds up planned sleeps, not measured time. Setting
             ' PlayAnimationWithAnyValue to True turns this check off.
             If (Not PlayAnimationWithAnyValue) AndAlso _
                 Not CallByName(ParentClass, MemberName, CallType.Get) = i - ChangeStep Then
 
-                Call IntegerAnimation(ParentClass, MemberName, ToValue, Duration - Pointer, EachTimeChange)
+                Call IntegerAnimation(ParentClass, MemberName, ToValue, Duration - Elapsed, EachTimeChange)
                 Return
             End If
 
@@ -146,7 +146,7 @@ Public Class Animation
             ' This method blocks its thread, so pumping messages keeps a UI-thread caller
             ' responsive between steps.
             Application.DoEvents()
-            Pointer += EachSleep
+            Elapsed += EachSleep
 
             Threading.Thread.Sleep(EachSleep)
         Next
@@ -176,7 +176,7 @@ Public Class Animation
         Value.MemberName = MemberName
         Value.ParentClass = ParentClass
         Dim EachSleep As Integer, GoMore As Boolean, _
-        Percent As Integer, i As Integer, Pointer As Integer
+        Remaining As Integer, i As Integer, Elapsed As Integer
         Dim t As Timer
 
         ' Already at the target: returns a new timer that is never enabled and has no handler,
@@ -205,11 +205,11 @@ Public Class Animation
         t.Enabled = True
         t.Interval = EachSleep
 
-        ' The lambda captures i, Pointer, Percent and GoMore. Every call, including each
+        ' The lambda captures i, Elapsed, Remaining and GoMore. Every call, including each
         ' restart, keeps its own progress in its own closure.
         Dim OnTick As EventHandler = Sub(sender As Object, e As EventArgs)
 
-                               Percent = If(Value.Value < ToValue, If(Value.Value < ToValue, _
+                               Remaining = If(Value.Value < ToValue, If(Value.Value < ToValue, _
                                                                       ToValue - Value.Value, _
                                                                       Value.Value - ToValue), _
                                             If(Value.Value < ToValue, _
@@ -217,9 +217,9 @@ Public Class Animation
                                                Value.Value - ToValue) * -1)
 
                                If ChangeStep < 0 Then
-                                   GoMore = Percent > ChangeStep
+                                   GoMore = Remaining > ChangeStep
                                Else
-                                   GoMore = Percent < ChangeStep
+                                   GoMore = Remaining < ChangeStep
                                End If
 
 
@@ -243,18 +243,18 @@ Public Class Animation
 
                                ' Same outside-change check as IntegerAnimation. This timer is
                                ' disposed, this handler is detached from it, and a new run
-                               ' starts on it from the current value with Duration - Pointer left.
+                               ' starts on it from the current value with Duration - Elapsed left.
                                If Not PlayAnimationWithAnyValue AndAlso _
                                    Not CallByName(ParentClass, MemberName, CallType.Get) = i - ChangeStep Then
                                    t.Dispose()
                                    RemoveHandler t.Tick, OnTick
-                                   BackgroundIntegerAnimation(ParentClass, MemberName, ToValue, Duration - Pointer, EachTimeChange,
+                                   BackgroundIntegerAnimation(ParentClass, MemberName, ToValue, Duration - Elapsed, EachTimeChange,
                                                               t)
                                    Return
                                End If
 
                                Value.Value = i
-                               Pointer += EachSleep
+                               Elapsed += EachSleep
                                i += ChangeStep
 
 
@@ -287,7 +287,7 @@ Public Class Animation
                                Optional ByVal EachStep As Double = 0.001, _
                                Optional ByVal CheckPlayingAttention As Integer = 4)
         Dim ChangeStep As Double
-        Dim Pointer As Integer
+        Dim Scale As Integer
         Dim Argument As AnimationArgument(Of Double)
         Dim Value As Double
         Dim EachSleep As Double
@@ -311,16 +311,16 @@ Public Class Animation
         End If
 
         Value = CallByName(ParentClass, MemberName, CallType.Get)
-        ' Pointer is 10 raised to the count of characters after the last "." in Str(EachStep).
+        ' Scale is 10 raised to the count of characters after the last "." in Str(EachStep).
         ' Str always uses "." whatever the culture. Example: Str(0.001) is " .001", three
-        ' digits, so Pointer = 1000.
-        Pointer = 10 ^ Str(EachStep).Substring(Str(EachStep).LastIndexOf(".") + 1).Length()
+        ' digits, so Scale = 1000.
+        Scale = 10 ^ Str(EachStep).Substring(Str(EachStep).LastIndexOf(".") + 1).Length()
 
         If Value - ToValue = 0 Then Return
         ' The distance is measured in units of the last decimal digit of EachStep, and each
-        ' step covers EachStep * Pointer of them. Example: 0 to 1 in 1000 ms with EachStep
+        ' step covers EachStep * Scale of them. Example: 0 to 1 in 1000 ms with EachStep
         ' 0.005 gives 1000 / (1 * 1000) * 5 = 5 ms.
-        EachSleep = Duration / If(Value < ToValue, (ToValue - Value) * Pointer, (Value - ToValue) * Pointer) * (EachStep * Pointer)
+        EachSleep = Duration / If(Value < ToValue, (ToValue - Value) * Scale, (Value - ToValue) * Scale) * (EachStep * Scale)
         ChangeStep = If(Value < ToValue, EachStep, (-EachStep))
 
         Argument = New AnimationArgument(Of Double)
@@ -399,7 +399,7 @@ Public Class Animation
         ChangeColor.MemberName = MemberName
 
         Argument = New ColorArgument
-        Argument.Cco = ChangeColor
+        Argument.Member = ChangeColor
         Argument.Duration = Duration
         Argument.ToValue = ToValue
         Argument.EachTimeChange = EachTimeChange
@@ -469,8 +469,8 @@ Public Class Animation
     End Function
 
     Private Sub ColorA(ByVal Argument As ColorArgument)
-        Me.ColorAnimation(Argument.Cco.ParentClass, _
-                 Argument.Cco.MemberName, _
+        Me.ColorAnimation(Argument.Member.ParentClass, _
+                 Argument.Member.MemberName, _
                          Argument.ToValue, _
                          Argument.Duration)
 
@@ -482,19 +482,19 @@ Public Class Animation
     ''' </summary>
     Private Sub Blue(ByVal e As Object)
         Dim Argument As ColorArgument = e
-        Me.IntegerAnimation(Argument.Cco, "B", Argument.ToValue.B, Argument.Duration, Argument.EachTimeChange)
+        Me.IntegerAnimation(Argument.Member, "B", Argument.ToValue.B, Argument.Duration, Argument.EachTimeChange)
     End Sub
     Private Sub Green(ByVal e As Object)
         Dim Argument As ColorArgument = e
-        Me.IntegerAnimation(Argument.Cco, "G", Argument.ToValue.G, Argument.Duration, Argument.EachTimeChange)
+        Me.IntegerAnimation(Argument.Member, "G", Argument.ToValue.G, Argument.Duration, Argument.EachTimeChange)
     End Sub
     Private Sub Red(ByVal e As Object)
         Dim Argument As ColorArgument = e
-        Me.IntegerAnimation(Argument.Cco, "R", Argument.ToValue.R, Argument.Duration, Argument.EachTimeChange)
+        Me.IntegerAnimation(Argument.Member, "R", Argument.ToValue.R, Argument.Duration, Argument.EachTimeChange)
     End Sub
     Private Sub Alpha(ByVal e As Object)
         Dim Argument As ColorArgument = e
-        Me.IntegerAnimation(Argument.Cco, "A", Argument.ToValue.A, Argument.Duration, Argument.EachTimeChange)
+        Me.IntegerAnimation(Argument.Member, "A", Argument.ToValue.A, Argument.Duration, Argument.EachTimeChange)
     End Sub
 
 
@@ -558,7 +558,7 @@ Public Class Animation
 
 
         Dim EachSleep As Integer, _
-            Value As Integer, Pointer As Integer
+            Value As Integer, Elapsed As Integer
 
         Try
             Value = ParentClass.X
@@ -590,7 +590,7 @@ Public Class Animation
                 If Not ParentClass.X = i - If(Value < ToValue, 1, -1) Then
                     Call XPointAnimation(ParentClass, _
                          ToValue, _
-                         Duration - Pointer, PA)
+                         Duration - Elapsed, PA)
                     Return
                 End If
             End If
@@ -600,7 +600,7 @@ Public Class Animation
             ' kept when the combined point is written.
             Me.AccessControl(PA, New Point(i, CallByName(PA.Member.ParentClass, PA.Member.MemberName, CallType.Get).Y))
             Application.DoEvents()
-            Pointer += EachSleep
+            Elapsed += EachSleep
             Threading.Thread.Sleep(EachSleep)
         Next
 
@@ -627,7 +627,7 @@ Public Class Animation
 
 
         Dim EachSleep As Integer, _
-            Value As Integer, Pointer As Integer
+            Value As Integer, Elapsed As Integer
 
         Try
             Value = ParentClass.Y
@@ -655,7 +655,7 @@ Public Class Animation
                 If Not ParentClass.Y = i - If(Value < ToValue, 1, -1) Then
                     Call YPointAnimation(ParentClass, _
                     ToValue, _
-                    Duration - Pointer, PA)
+                    Duration - Elapsed, PA)
                     Return
                 End If
             End If
@@ -665,7 +665,7 @@ Public Class Animation
             ' kept when the combined point is written.
             Me.AccessControl(PA, New Point(CallByName(PA.Member.ParentClass, PA.Member.MemberName, CallType.Get).x, i))
             Application.DoEvents()
-            Pointer += EachSleep
+            Elapsed += EachSleep
             Threading.Thread.Sleep(EachSleep)
         Next
     End Sub
@@ -728,7 +728,7 @@ Public Class Animation
                                      ByVal Duration As Integer, ByVal PA As SizeArgument)
 
         Dim EachSleep As Integer, _
-            Value As Integer, Pointer As Integer
+            Value As Integer, Elapsed As Integer
 
 
         Try
@@ -755,7 +755,7 @@ Public Class Animation
                 If Not Member.Value.Width = i - If(Value < ToValue, 1, -1) Then
                     Call XSizeAnimation(Member, _
                      ToValue, _
-                     Duration - Pointer, PA)
+                     Duration - Elapsed, PA)
                     Return
                 End If
             End If
@@ -764,7 +764,7 @@ Public Class Animation
             ' reset.
             Me.AccessSize(PA, New Size(i, Member.Value.Height))
             Application.DoEvents()
-            Pointer += EachSleep
+            Elapsed += EachSleep
             Threading.Thread.Sleep(EachSleep)
 
         Next
@@ -779,7 +779,7 @@ Public Class Animation
                                      ByVal ToValue As Integer, _
                                      ByVal Duration As Integer, ByVal PA As SizeArgument)
         Dim EachSleep As Integer, _
-                           Value As Integer, Pointer As Integer
+                           Value As Integer, Elapsed As Integer
 
 
         Try
@@ -806,7 +806,7 @@ Public Class Animation
                 If Not Member.Value.Height = i - If(Value < ToValue, 1, -1) Then
                     Call YSizeAnimation(Member, _
                      ToValue, _
-                     Duration - Pointer, PA)
+                     Duration - Elapsed, PA)
                     Return
                 End If
             End If
@@ -815,7 +815,7 @@ Public Class Animation
             ' reset.
             Me.AccessSize(PA, New Size(Member.Value.Width, i))
             Application.DoEvents()
-            Pointer += EachSleep
+            Elapsed += EachSleep
             Threading.Thread.Sleep(EachSleep)
 
         Next

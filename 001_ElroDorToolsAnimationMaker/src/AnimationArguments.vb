@@ -12,7 +12,7 @@ Class ColorArgument
     ''' The member that will be changed animatedly.
     ''' </summary>
     ''' <remarks></remarks>
-    Property Cco As ChangingColor
+    Property Member As ChangingColor
     ''' <summary>
     ''' The duration of the animation in milliseconds.
     ''' </summary>
