@@ -108,9 +108,8 @@ Public Class FileSplitter
 
                 RaiseEvent SplitProgressUpdated(Me, New ProgressEventArgs With {.OverallProgress = progress, .CurrentProgress = counterFile})
 
-                ' A negative size means the read already passed [end]. The Catch below passes any
-                ' exception on to the caller, and Finally still closes both
-                ' streams.
+                ' A negative size means the read already passed [end]. The exception goes on to the
+                ' caller, and Finally still closes both streams.
                 If bufsize < 0 Then
                     Throw New ArgumentException("The number of parts is too much for this file size.")
                 End If
@@ -119,8 +118,6 @@ Public Class FileSplitter
                 ' the loop.
                 System.Windows.Forms.Application.DoEvents()
             End While
-        Catch ex As Exception
-            Throw
         Finally
             ' Overall progress is handed back so the next part's progress starts where this one
             ' ended.
@@ -252,7 +249,7 @@ Public Class FileSplitter
         ' goes on while Cut wrote exactly splitsize bytes. A 2500-byte file with splitsize 1000
         ' gives 1000, 1000 and 500. A 2000-byte file makes a third, empty call whose file Cut
         ' deletes.
-        While (Cut(src, dest & "." & Format(Math.Max(Interlocked.Increment(filecounter), filecounter - 1), "000"), start, splitEnd, bufsize, counter, CInt(LastProgress), LastProgress, splitsize) = splitsize)
+        While (Cut(src, dest & "." & Format(Interlocked.Increment(filecounter), "000"), start, splitEnd, bufsize, counter, CInt(LastProgress), LastProgress, splitsize) = splitsize)
 
             start = splitEnd
             splitEnd = splitEnd + splitsize

@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ''' <summary>
 ''' One start/end offset pair, fixed once constructed.
 ''' </summary>
@@ -55,7 +53,8 @@ Friend Class RangeCollection
         Dim counter As Integer = 0
         For Each rng As Range In Me
             arr(counter, 0) = rng.Start
-            arr(Math.Min(Interlocked.Increment(counter), counter - 1), 1) = rng.[End]
+            arr(counter, 1) = rng.[End]
+            counter += 1
 
         Next
 
