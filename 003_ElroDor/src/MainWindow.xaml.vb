@@ -81,8 +81,7 @@ Partial Public Class MainWindow : Inherits AeroWindow
         NewAnimation.FillBehavior = FillBehavior.Stop
         Control.SetValue([Property], If(AutoReserve, From, [To]))
         Storyboard.SetTargetName(NewAnimation, Control.Name)
-        Dim a As New PropertyPath([Property])
-        Storyboard.SetTargetProperty(NewAnimation, a)
+        Storyboard.SetTargetProperty(NewAnimation, New PropertyPath([Property]))
         Dim NewStoryBoard = New Storyboard()
         NewStoryBoard.Children.Add(NewAnimation)
         NewStoryBoard.Begin(Control)
@@ -311,7 +310,7 @@ Partial Public Class MainWindow : Inherits AeroWindow
     ''' The menu items behave as a radio group. IsCheckable lets a click uncheck the current item,
     ''' so it is checked again before all the others are cleared.
     ''' </summary>
-    Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles SH.Click, SBN.Click, SAN.Click, SL.Click, SN.Click
+    Private Sub SplitPC_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles SH.Click, SBN.Click, SAN.Click, SL.Click, SN.Click
         If sender.IsChecked = False Then
             sender.IsChecked = True
         End If
@@ -415,7 +414,7 @@ Partial Public Class MainWindow : Inherits AeroWindow
         UpdateStatus()
     End Sub
 
-    Private Sub ToutS_TextChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles TSrcS.TextChanged
+    Private Sub TSrcS_TextChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles TSrcS.TextChanged
         UpdateStatus()
     End Sub
 
@@ -625,9 +624,8 @@ Partial Public Class MainWindow : Inherits AeroWindow
         For Each File As Sourse In SelectedSourses.OrderBy(Function(S) sourses.IndexOf(S))
             Dim FileIndex As Integer = Msf.Items.IndexOf(File)
             If FileIndex = 0 Then Continue For
-            Dim File2 As Sourse = Msf.Items.Item(FileIndex)
             sourses.RemoveAt(FileIndex)
-            sourses.Insert(FileIndex - 1, File2)
+            sourses.Insert(FileIndex - 1, File)
         Next
         UpdateMsf()
         ' After the refresh, only the first selected item is selected again, one row higher.
@@ -645,19 +643,14 @@ Partial Public Class MainWindow : Inherits AeroWindow
         For Each File As Sourse In SelectedSourses.OrderByDescending(Function(S) sourses.IndexOf(S))
             Dim FileIndex As Integer = Msf.Items.IndexOf(File)
             If FileIndex = sourses.Count - 1 Then Continue For
-            Dim File2 As Sourse = Msf.Items.Item(FileIndex)
             sourses.RemoveAt(FileIndex)
-            sourses.Insert(FileIndex + 1, File2)
+            sourses.Insert(FileIndex + 1, File)
         Next
         UpdateMsf()
         Msf.SelectedIndex = SelectedIndex + 1
     End Sub
 
-    ''' <summary>
-    ''' This handles Drop, not DragEnter.
-    ''' </summary>
-    Private Sub Msf_DragEnter(ByVal sender As System.Object, ByVal e As System.Windows.DragEventArgs) Handles Msf.Drop
-        Dim formats = e.Data.GetFormats
+    Private Sub Msf_Drop(ByVal sender As System.Object, ByVal e As System.Windows.DragEventArgs) Handles Msf.Drop
         Dim filenames As Object = e.Data.GetData(DataFormats.FileDrop)
         If filenames Is Nothing Then Exit Sub
         ' This uses the same ordering by last extension as the Add button. Drops with no file list
