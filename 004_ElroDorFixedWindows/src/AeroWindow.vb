@@ -23,8 +23,8 @@ Public Class AeroWindow
     Private AMTop As Integer
     Private AMBottom As Integer
 
-    Private ACt As Media.Color
-    Private ATt As Boolean
+    Private LastAeroColor As Media.Color
+    Private LastAeroTransparency As Boolean
 
     Private _DragAeroArea As Boolean
     Private _DragWindow As Boolean
@@ -190,8 +190,8 @@ Public Class AeroWindow
 
         ' Snapshots compared in the colorization handler, so AeroColorChanged and
         ' AeroTransparentyChanged fire only for the value that actually changed.
-        ACt = AeroColor
-        ATt = AeroTransparentyEnabled
+        LastAeroColor = AeroColor
+        LastAeroTransparency = AeroTransparentyEnabled
 
         DragAeroArea = True
         DragWindow = False
@@ -343,13 +343,13 @@ Public Class AeroWindow
     ''' events and are updated so each change is reported once.
     ''' </summary>
     Private Sub AeroWindow_AeroColorOrTransparentyChanged(ByVal Sender As System.Object, ByVal NewColor As System.EventArgs) Handles Me.AeroColorOrTransparentyChanged
-        If AeroColor <> ACt Then
-            ACt = AeroColor
+        If AeroColor <> LastAeroColor Then
+            LastAeroColor = AeroColor
             RaiseEvent AeroColorChanged(Me, System.EventArgs.Empty)
         End If
 
-        If AeroTransparentyEnabled <> ATt Then
-            ATt = AeroTransparentyEnabled
+        If AeroTransparentyEnabled <> LastAeroTransparency Then
+            LastAeroTransparency = AeroTransparentyEnabled
             RaiseEvent AeroTransparentyChanged(Me, System.EventArgs.Empty)
         End If
 
